@@ -151,14 +151,14 @@ Public Class ProData
                 Else
                     MissingChild.Add(i)
                 End If
-                Profile.BoxSetContents = Children.ToArray
-                Profile.MissingChildren = MissingChild.ToArray
-                Profile.NumberOfMissingChildren = MissingChild.Count
-                Profile.NumberOfBoxsetChildren = Children.Count
-                ' A parent with no children left in the file is no longer treated as a box set
-                ' parent.
-                If Children.Count = 0 Then Profile.IsBoxSetParent = False
             Next
+            Profile.BoxSetContents = Children.ToArray
+            Profile.MissingChildren = MissingChild.ToArray
+            Profile.NumberOfMissingChildren = MissingChild.Count
+            Profile.NumberOfBoxsetChildren = Children.Count
+            ' A parent with no children left in the file is no longer treated as a box set
+            ' parent.
+            If Children.Count = 0 Then Profile.IsBoxSetParent = False
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
@@ -238,6 +238,7 @@ Public Class ProData
                                    ' its earlier value, and on cancel it holds only the viewers
                                    ' read so far.
                                    m_Users = users
+                                   CheckMissingChildren()
                                    reader.Close()
                                End Using
                            Catch ex As Exception
