@@ -42,6 +42,8 @@ Public Class UcCcQuery
 
 		Try
 			m_ByList.Clear()
+			m_CastList.Clear()
+			m_CrewList.Clear()
 			m_Dict = Dict
 			m_bgw.WorkerReportsProgress = True
 
