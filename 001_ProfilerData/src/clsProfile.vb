@@ -32,7 +32,7 @@ Public Class clsProfile
     ''' </summary>
     Public Function BuildProfile(xmlProfile As XElement) As String
         Try
-            ' As in the other classes, a bad value ends the loop, so the elements after it are not
+            ' As in the other classes, an exception ends the loop, so the elements after it are not
             ' read.
             For Each e As XElement In xmlProfile.Elements
                 Select Case e.Name.LocalName
