@@ -57,7 +57,8 @@ Public Class clsLocks
                     Case "CaseType" : CaseType = CBool(el.Value)
                     Case "VideoFormats" : VideoFormats = CBool(el.Value)
                     Case "Rating" : Rating = CBool(el.Value)
-                    Case Else : Stop
+                    Case Else
+                        ' A lock name not listed here, such as a newer one, is passed over.
                 End Select
             Next
         Catch ex As Exception

@@ -214,12 +214,12 @@ Public Class UcCcQuery
 		Try
 			' Changing the extension to .txt makes Process.Start open the file with the program
 			' registered for text files.
-			Dim FileStr = Path.GetTempFileName.Replace(".tmp", ".txt")
-			Dim sw As New StreamWriter(FileStr)
-			For i = 0 To lstBY.Items.Count - 1
-				sw.WriteLine(lstBY.Items(i))
-			Next
-			sw.Close()
+			Dim FileStr = Path.ChangeExtension(Path.Combine(Path.GetTempPath, Path.GetRandomFileName), ".txt")
+			Using sw As New StreamWriter(FileStr)
+				For i = 0 To lstBY.Items.Count - 1
+					sw.WriteLine(lstBY.Items(i))
+				Next
+			End Using
 
 			System.Diagnostics.Process.Start(FileStr)
 

@@ -80,19 +80,22 @@ Public Class clsUpdate
             Dim a() As String
             Dim n As Integer
 
-            While sr.Peek >= 0
-                ' Only lines with exactly two whitespace-separated fields, "name version", are
-                ' kept. Double spaces add an empty field, so such a line is skipped.
-                a = sr.ReadLine.Split()
-                n = a.Count
+            ' Closing the reader closes the response stream, and with it the connection.
+            Using sr
+                While sr.Peek >= 0
+                    ' Only lines with exactly two whitespace-separated fields, "name version", are
+                    ' kept. Double spaces add an empty field, so such a line is skipped.
+                    a = sr.ReadLine.Split()
+                    n = a.Count
 
-                If n = 2 Then
-                    ' A repeated name throws here. Pairs already read stay, and the flag keeps its
-                    ' value.
-                    dict.Add(a(0), a(1))
-                    ReturnFlag = True
-                End If
-            End While
+                    If n = 2 Then
+                        ' A repeated name throws here. Pairs already read stay, and the flag keeps its
+                        ' value.
+                        dict.Add(a(0), a(1))
+                        ReturnFlag = True
+                    End If
+                End While
+            End Using
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

@@ -87,7 +87,11 @@ Public Class winJolieSettings
     End Sub
 
     Private Sub chkUseLocalIP_Checked(sender As Object, e As RoutedEventArgs) Handles chkUseLocalIP.Checked
-        txtIpAddress.Text = GetIpAddress()
+        Try
+            txtIpAddress.Text = GetIpAddress()
+        Catch ex As Exception
+            clsError.ShowError(ex)
+        End Try
     End Sub
 
     Public Shared Function GetIpAddress() As String

@@ -50,9 +50,10 @@ Public Class winError
     Private Sub btnEmail_Click(sender As Object, e As RoutedEventArgs) Handles btnEmail.Click
         Try
             Dim EmailAddr As String = "support@software.example"
-            Dim Subject As String = $"Error in {txtProgram.Text}"
-            ' %0D%0A is the URL-encoded CR LF that gives line breaks in a mailto body.
-            Dim Body As String = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0ATime: {txtTime.Text}%0D%0AOS: {txtOS.Text}%0D%0A%0D%0A{txtError.Text.Replace(vbCrLf, "%0D%0A")}"
+            Dim Subject As String = Uri.EscapeDataString($"Error in {txtProgram.Text}")
+            ' Escaped, each CR LF becomes %0D%0A, which gives line breaks in a mailto body. The
+            ' error text holds line feeds alone.
+            Dim Body As String = Uri.EscapeDataString($"{txtProgram.Text} ver. {txtVersion.Text}{vbCrLf}Time: {txtTime.Text}{vbCrLf}OS: {txtOS.Text}{vbCrLf}{vbCrLf}{txtError.Text.Replace(vbLf, vbCrLf)}")
 
             Process.Start($"mailto:{EmailAddr}?subject={Subject}&body={Body}")
 
