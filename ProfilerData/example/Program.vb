@@ -8,7 +8,7 @@ Imports ProfilerData
 Module Program
     Function Main(args As String()) As Integer
         If args.Length <> 1 Then
-            Console.WriteLine("Usage: dotnet run --project 001_ProfilerData/example -- <collection.xml>")
+            Console.WriteLine("Usage: dotnet run --project ProfilerData/example -- <collection.xml>")
             Return 2
         End If
 
