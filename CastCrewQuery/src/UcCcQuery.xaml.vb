@@ -409,13 +409,13 @@ Public Class UcCcQuery
 
 		Try
 			If grdResult.SelectedCells.Count > 0 Then
-				Dim Index As DataGridCellInfo = grdResult.SelectedCells(0)
-				If Index.Column.Header <> "Select" Then
-					Dim Dview As DataView = Index.Item.Dataview
+				Dim Cell As DataGridCellInfo = grdResult.SelectedCells(0)
+				If Cell.Column.Header <> "Select" Then
+					Dim DView As DataView = Cell.Item.DataView
 					' The grid's ItemsSource is this same sorted DataView, so a row's position in
 					' grdResult.Items is also its position in the view.
-					Dim i = grdResult.Items.IndexOf(Index.Item)
-					Dim Id As String = Dview(i).Row.Item("ID")
+					Dim i = grdResult.Items.IndexOf(Cell.Item)
+					Dim Id As String = DView(i).Row.Item("ID")
 					If clsSettings.UseHttpJolie Then clsJolie.SelectProfile(Id) Else clsProfiler.SelectProfile(Id)
 				End If
 

@@ -46,7 +46,7 @@ Public Class ucCastQuery
                 txtName.Text = CastName
 
                 '- Read cast members and populate combo box
-                Dim dict As New SortedList(Of String, String)
+                Dim RoleCounts As New SortedList(Of String, Integer)
 
                 For Each Item As String In IdList
                     For Each actor As ProfilerData.clsActor In g_Dict(Item).Actors
@@ -59,12 +59,12 @@ Public Class ucCastQuery
                                 actor.Role = "[unspecified]"
                             End If
 
-                            If Not dict.ContainsKey(actor.Role) Then
-                                dict.Add(actor.Role, 1)
+                            If Not RoleCounts.ContainsKey(actor.Role) Then
+                                RoleCounts.Add(actor.Role, 1)
                             Else
-                                Dim num As Integer = dict.Item(actor.Role)
+                                Dim num As Integer = RoleCounts.Item(actor.Role)
                                 num += 1
-                                dict.Item(actor.Role) = num
+                                RoleCounts.Item(actor.Role) = num
                             End If
                         End If
                     Next
@@ -76,10 +76,10 @@ Public Class ucCastQuery
                 cbi.Tag = "Any role"
                 cboRole.Items.Add(cbi)
 
-                For Each key In dict.Keys
+                For Each key In RoleCounts.Keys
                     Dim cbi2 As ComboBoxItem = New ComboBoxItem()
 
-                    Dim num As Integer = dict.Item(key)
+                    Dim num As Integer = RoleCounts.Item(key)
                     ' Counts appear only when above one, e.g. "Director [3]"; Tag keeps the bare
                     ' role for matching.
                     If num = 1 Then

@@ -24,28 +24,28 @@ Public Class winName
             lstNames.Items.Clear()
             ' Leading spaces are ignored and matching is case-insensitive. Empty input leaves the
             ' list empty.
-            Dim tmpStr As String = txtSearch.Text.ToLower.TrimStart
+            Dim SearchText As String = txtSearch.Text.ToLower.TrimStart
             Dim StartPos As Integer = -1
-            If tmpStr <> String.Empty Then
+            If SearchText <> String.Empty Then
                 ' This relies on all keys sharing the prefix forming one run in sorted order.
                 ' Typing "sm" finds the first "Sm..." key, then collects keys until one doesn't
                 ' match.
                 For i As Integer = 0 To m_List.Count - 1
-                    If m_List.Keys(i).ToLower.StartsWith(tmpStr) Then
+                    If m_List.Keys(i).ToLower.StartsWith(SearchText) Then
                         StartPos = i
                         Exit For
                     End If
                 Next
 
                 If StartPos >= 0 Then
-                    Dim tmpStr2 As String = m_List.Keys(StartPos)
-                    While tmpStr2.ToLower.StartsWith(tmpStr)
-                        lstNames.Items.Add(tmpStr2)
+                    Dim Key As String = m_List.Keys(StartPos)
+                    While Key.ToLower.StartsWith(SearchText)
+                        lstNames.Items.Add(Key)
                         StartPos += 1
                         ' This checks the bound before reading the next key, so a run ending at
                         ' the last key stops cleanly.
                         If StartPos > m_List.Count - 1 Then Exit While
-                        tmpStr2 = m_List.Keys(StartPos)
+                        Key = m_List.Keys(StartPos)
                     End While
                 End If
             End If
