@@ -22,10 +22,9 @@ Public Class clsUpdate
             If Not dict.ContainsKey(ProgName) Then Return String.Empty
             ' An exact string match means no update, so the numeric comparison is skipped.
             If dict(ProgName) = CurrentVersion Then Return String.Empty
-            Dim tmpString As String = dict(ProgName)
             ' A listed version equal to or older than the current one is not offered.
             If Not NewExists(ProgName, CurrentVersion) Then Return String.Empty
-            Return tmpString
+            Return dict(ProgName)
         Catch ex As Exception
             clsError.ShowError(ex)
             Return String.Empty
@@ -53,7 +52,6 @@ Public Class clsUpdate
     Public Shared Function CheckUpdate() As String
         Dim v As Version = My.Application.Info.Version
         Dim currentVer As String = String.Format("{0}.{1}.{2}", v.Major, v.Minor, v.Build)
-        v = Nothing
 
         Return CheckUpdate(My.Application.Info.ProductName, currentVer)
     End Function
@@ -78,7 +76,6 @@ Public Class clsUpdate
             sr = New StreamReader(rd)
 
             Dim a() As String
-            Dim n As Integer
 
             ' Closing the reader closes the response stream, and with it the connection.
             Using sr
@@ -86,9 +83,8 @@ Public Class clsUpdate
                     ' Only lines with exactly two whitespace-separated fields, "name version", are
                     ' kept. Double spaces add an empty field, so such a line is skipped.
                     a = sr.ReadLine.Split()
-                    n = a.Count
 
-                    If n = 2 Then
+                    If a.Count = 2 Then
                         ' A repeated name throws here. Pairs already read stay, and the flag keeps its
                         ' value.
                         dict.Add(a(0), a(1))

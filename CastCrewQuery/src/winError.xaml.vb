@@ -28,7 +28,7 @@ Public Class winError
     Private Function FilterErrorText(ErrorText As String) As String
         ' Splitting on CR alone leaves the LF at the start of each later piece, which keeps the
         ' appended lines on separate lines.
-        Dim Text() As String = ErrorText.Split((vbCr))
+        Dim Text() As String = ErrorText.Split(vbCr)
 
         Dim sb As New System.Text.StringBuilder
 
