@@ -37,10 +37,10 @@ Public Class clsUpdate
     ''' <param name="assembly"></param>
     ''' <returns>String.Empty if no update is found</returns>
     Public Shared Function CheckUpdate(ByVal assembly As Reflection.Assembly) As String
-        Dim a() As String = assembly.FullName.Split(","c)
-        Dim progname As String = a(0)
-        Dim a1() As String = a(1).Split("="c)(1).Split("."c)
-        Dim version As String = String.Join(".", {a1(0), a1(1), a1(2)})
+        Dim NameParts() As String = assembly.FullName.Split(","c)
+        Dim progname As String = NameParts(0)
+        Dim VersionParts() As String = NameParts(1).Split("="c)(1).Split("."c)
+        Dim version As String = String.Join(".", {VersionParts(0), VersionParts(1), VersionParts(2)})
 
         Return CheckUpdate(progname, version)
     End Function
@@ -75,19 +75,19 @@ Public Class clsUpdate
             End Try
             sr = New StreamReader(rd)
 
-            Dim a() As String
+            Dim Fields() As String
 
             ' Closing the reader closes the response stream, and with it the connection.
             Using sr
                 While sr.Peek >= 0
                     ' Only lines with exactly two whitespace-separated fields, "name version", are
                     ' kept. Double spaces add an empty field, so such a line is skipped.
-                    a = sr.ReadLine.Split()
+                    Fields = sr.ReadLine.Split()
 
-                    If a.Count = 2 Then
+                    If Fields.Count = 2 Then
                         ' A repeated name throws here. Pairs already read stay, and the flag keeps its
                         ' value.
-                        dict.Add(a(0), a(1))
+                        dict.Add(Fields(0), Fields(1))
                         ReturnFlag = True
                     End If
                 End While
